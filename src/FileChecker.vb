@@ -200,6 +200,23 @@ Public Class FileChecker : Implements IDisposable
     End Function
 
     ''' <summary>
+    ''' Takes the marker when it is missing, stale (not Arraival) or held under the same Unique, and
+    ''' then writes it when write is set. A live marker of another Unique answers False.
+    ''' </summary>
+    Public Function CheckedOwnership(Optional ByVal write As Boolean = True) As Boolean
+        If Me.Check() Then
+            Dim buf As String() = Me.Read()
+            If Me.Arraival(buf) AndAlso Not Me.Reserved(buf, False) Then
+                Return False
+            End If
+        End If
+        If write Then
+            Return Me.Write()
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Deletes the marker so others can take it. A failure is logged, not thrown.
     ''' </summary>
     Public Sub Release()

@@ -935,7 +935,7 @@ Public Class MailSender
                 Dim accountitem As MailAccountItem = item.MailAccount
                 ' The From name passes through the same kana widening as the subject, because it
                 ' is sent as ISO-2022-JP too.
-                Dim fromaddress As MailAddress = accountitem(True)
+                Dim fromaddress As MailAddress = accountitem.MailFrom(True)
                 Dim toaddress As String = String.Empty
                 Dim title As String = String.Empty
                 Dim body As String = String.Empty
@@ -964,7 +964,7 @@ Public Class MailSender
                 If SystemParameter.BccAddress <> String.Empty Then
                     msg.BCC = New MailAddresses(SystemParameter.BccAddress, ";")
                 End If
-                msg.Header.Add(HeaderLabelType.ReplyTo, accountitem(False).Address)
+                msg.Header.Add(HeaderLabelType.ReplyTo, accountitem.MailFrom(False).Address)
                 msg.Subject = ReplacingProhibitionWord(title)
                 ' Half-width kana are widened before lines are wrapped, so the wrap length counts
                 ' the widened text.

@@ -132,7 +132,7 @@ Public Class SendMail
                 .Security = Security.None
                 ' The HELO name must be ASCII; see GetComputerName.
                 .HelloName = GetComputerName(My.Computer.Name)
-                .MailFrom = item.FullFromAddress
+                .MailFrom = item.MailFrom(True)
                 .Server = item.SmtpServer
                 .ServerPort = item.SmtpPortNo
                 ' TimeOut is in seconds and the client expects milliseconds, so 30 becomes 30000.

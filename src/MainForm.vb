@@ -25,6 +25,8 @@ Public Class MainForm
     Protected Shared _applicationPath As String = String.Empty
     'ロックファイル所有権
     Protected Shared _lockOwnership As Boolean = False
+    'ロックファイル
+    Protected Shared StepLocker As New FileChecker
     'パラメーター反映
     Protected Shared _readParameter As Boolean = False
     '配信準備完了

@@ -91,7 +91,7 @@ Public Class SystemParameter
                     ' This only raises the log level; turning DebugMonitor off never lowers it
                     ' again within a run.
                     If SystemParameter.DebugMonitor = True Then
-                        Logger.LogOutLevel = Logger.LEVEL.DLEBUG
+                        Logger.LogOutLevel = Logger.LEVEL.DEBUG
                     End If
 
                 End With

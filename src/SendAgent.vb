@@ -141,6 +141,16 @@ Public Class SendItem : Inherits BaseItem
         [Error]
     End Enum
 
+    ''' <summary>
+    ''' The same numbers as EnumSendAlertLevel, as MainForm reads them from AlertLevel and ログ.種類.
+    ''' </summary>
+    Public Enum AlertTypes
+        Info = 1
+        Complete = 1
+        Warning = 2
+        Errors = 3
+    End Enum
+
     Property SteplistId As Long = 0
     Property SerialNo As Long = 0
     Property StepId As Long = 0
@@ -333,7 +343,7 @@ Public Class SendItem : Inherits BaseItem
                 temp.Add(Me.PcEmail3)
             End If
             If temp.Count > 1 Then
-                Return String.Join(";", temp.ToArray(GetType(System.String)))
+                Return String.Join(";", CType(temp.ToArray(GetType(System.String)), String()))
             ElseIf temp.Count = 1 Then
                 Return temp(0).ToString()
             Else
@@ -358,7 +368,7 @@ Public Class SendItem : Inherits BaseItem
                 temp.Add(Me.MobileEmail3)
             End If
             If temp.Count > 1 Then
-                Return String.Join(";", temp.ToArray(GetType(System.String)))
+                Return String.Join(";", CType(temp.ToArray(GetType(System.String)), String()))
             ElseIf temp.Count = 1 Then
                 Return temp(0).ToString()
             Else
