@@ -22,7 +22,7 @@ Public Class HostFolder
         CreateDatabase(Path.Combine(folder, "B_db", "B6ProDB.mdb"), "B6ProDB.sql")
         CreateDatabase(Path.Combine(folder, "B_db", "B6ProMailDB.mdb"), "B6ProMailDB.sql")
         CreateDatabase(Path.Combine(folder, "B_db", "StepmailLogDB.mdb"), "StepmailLogDB.sql")
-        CreateDatabase(Path.Combine(folder, "B_log", "B_2000-" & Date.Now.ToString("yyyyMM") & ".log"), "HostLog.sql")
+        CreateDatabase(Path.Combine(folder, "B_log", "B_2000-" & Date.Now.ToString("yyyyMM", Globalization.CultureInfo.InvariantCulture) & ".log"), "HostLog.sql")
         Dim system As String = Path.Combine(folder, "B_system")
         Directory.CreateDirectory(system)
         File.WriteAllText(Path.Combine(system, "B_SysStep.ini"), "[Property]" & vbCrLf & "ScheduleInterval=60" & vbCrLf & "SendInterval=1" & vbCrLf &
@@ -54,7 +54,7 @@ Public Class HostFolder
     ''' </summary>
     Public Shared Sub PostNotice(ByVal folder As String, ByVal message As String)
         File.WriteAllLines(Path.Combine(folder, "stepmail_appmsg"),
-                           {Date.Now.ToString("yyyy/MM/dd HH:mm:ss"), "host", Guid.NewGuid().ToString(), message}, ShiftJis)
+                           {Date.Now.ToString("yyyy/MM/dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "host", Guid.NewGuid().ToString(), message}, ShiftJis)
     End Sub
 
 End Class

@@ -31,8 +31,8 @@ Namespace Global.System.Data.OleDb
         ''' </summary>
         Public Overrides ReadOnly Property DataSource As String
             Get
-                Dim part As String = ConnectionString.Split(";"c).FirstOrDefault(Function(p) p.Trim().StartsWith("Data Source=", StringComparison.OrdinalIgnoreCase))
-                Return If(part, "=").Substring(part.IndexOf("="c) + 1).Trim().Replace("\", "/")
+                Dim part As String = If(ConnectionString.Split(";"c).FirstOrDefault(Function(p) p.Trim().StartsWith("Data Source=", StringComparison.OrdinalIgnoreCase)), "=")
+                Return part.Substring(part.IndexOf("="c) + 1).Trim().Replace("\", "/")
             End Get
         End Property
 
