@@ -19,6 +19,8 @@ Public Class HistoryAndKeyTests
             Assert.Equal(3, found.Rows.Count)
             Assert.Equal(Date.Today.AddHours(12), CDate(found.Rows(0)("日時")))
             Assert.Equal(4, form.ReadLog(True).Rows.Count)
+            form.ShowLog(form.ReadLog(True))
+            Assert.Equal({"情報", "情報", "注意", "エラー"}, form.logDataGridView.Rows.Cast(Of Windows.Forms.DataGridViewRow)().Select(Function(r) CStr(r.Cells("種類").FormattedValue)))
 
             Assert.True(form.DeleteLog())
             Assert.Equal({3}, form.ReadLog(True).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("種類"))))

@@ -31,6 +31,24 @@ Public Class ParameterAndLockTests
     End Sub
 
     <Fact>
+    Public Sub DebugMonitorShowsLoopAndLogMessagesOnlyWhenSet()
+        Using form As New TestMainForm(TestData.NewFolder())
+            SystemParameter.DebugMonitor = False
+            form.Monitor(" Thread Loop Start...")
+            Assert.False(form.MonitorWindow.Visible)
+
+            SystemParameter.DebugMonitor = True
+            form.Log(Logger.LEVEL.DEBUG, "debug line")
+            form.Log(Logger.LEVEL.WARN, "warn line")
+            Assert.True(form.MonitorWindow.Visible)
+            Assert.EndsWith(" Thread Loop Start...", CStr(form.MonitorWindow.mainListBox.Items(0)))
+            Assert.Equal({"warn line"}, form.MonitorWindow.subListBox.Items.Cast(Of String)())
+            form.MonitorWindow.Close()
+        End Using
+        SystemParameter.DebugMonitor = False
+    End Sub
+
+    <Fact>
     Public Sub LockIsTakenWhenFreeStaleOrOwnAndRefusedWhileAnotherHoldsIt()
         Dim lockFile As String = Path.GetTempFileName()
         File.Delete(lockFile)

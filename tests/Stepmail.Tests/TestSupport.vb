@@ -26,6 +26,24 @@ Public Class TestMainForm
         Return CheckApplicationMessage()
     End Function
 
+    Public Sub ShowLog(ByVal dt As DataTable)
+        logDataGridViewRefresh(dt)
+    End Sub
+
+    Public Sub Monitor(ByVal message As String)
+        mainWorkerMonitor(message, True)
+    End Sub
+
+    Public Sub Log(ByVal lv As RL3.Utilities.Logger.LEVEL, ByVal message As String)
+        LogOutput(lv, message)
+    End Sub
+
+    Public ReadOnly Property MonitorWindow As MonitorForm
+        Get
+            Return _monitorForm
+        End Get
+    End Property
+
 End Class
 
 Public Module TestData
