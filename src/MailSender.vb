@@ -423,6 +423,7 @@ Public Class MailSender
                     .URL = companyitem.URL
                     .Ph_URL = companyitem.Ph_URL
                     .TodayStyle = companyitem.TodayStyle
+                    .NewUpdate = companyitem.NewUpdate
                 End With
 
                 ' Duplicates are dropped silently. Real items are keyed by customer list and step,

@@ -50,6 +50,9 @@ Public Class SchedulerTests
             TestData.Execute(dream, "UPDATE 配信予定リスト SET 送信日時=? WHERE 顧客リストID=1 AND ステップNo=1", TestData.Stamp(late))
             TestData.Execute(dream, "DELETE FROM 配信予定リスト WHERE 顧客リストID=2 AND ステップNo=2")
             TestData.Execute(dream, "INSERT INTO ステップ送信テスト (シナリオID,ステップNo,分割番号) VALUES (1,1,0)")
+            File.WriteAllText(folder & "B_system/B_SysHp.ini", "[Homepage]" & vbCrLf & "NewUpDate=7" & vbCrLf, Encoding.GetEncoding("shift_jis"))
+            TestData.Execute(dream, "INSERT INTO B_物件 (物件番号,物件分類,HP公開,登録日,公開オプション,元付業者No,客付業者No) VALUES (3,0,1,?,0,0,0)", Date.Today.AddDays(-3).ToString("yy/MM/dd", Globalization.CultureInfo.InvariantCulture))
+            TestData.Execute(dream, "UPDATE ステップ SET PC本文=PC本文 || '新着 [[ %新着全物件数% ]] 件' WHERE シナリオID=1 AND ステップNo=1")
             dreamLog.ApplicationPath = folder
             SystemParameter.SendInterval = 0
             SystemParameter.AutoReturn = 20
@@ -73,7 +76,7 @@ Public Class SchedulerTests
             Assert.Equal("ステップ配信係", taro.From.Mailboxes.Single().Name)
             Assert.Equal("step@example.jp", taro.ReplyTo.Mailboxes.Single().Address)
             Assert.Equal("iso-2022-jp", taro.Body.ContentType.Charset.ToLowerInvariant())
-            Assert.Equal({"テスト不動産 です。テスト 物件 2 件", "をご用意しています。"}, taro.TextBody.Replace(vbCr, "").TrimEnd().Split(CChar(vbLf)))
+            Assert.Equal({"テスト不動産 です。テスト 物件 3 件", "をご用意しています。新着 1 件"}, taro.TextBody.Replace(vbCr, "").TrimEnd().Split(CChar(vbLf)))
             Assert.Contains(server.Messages, Function(m) m.Recipients.Contains("<bcc@example.jp>"))
             Assert.Equal(2, mails.Where(Function(m) m.Subject.StartsWith(SharedParameter.TestTitle)).Count())
             Assert.StartsWith(SharedParameter.TestMessage, mails.First(Function(m) m.Subject.StartsWith(SharedParameter.TestTitle)).TextBody.Replace(vbCr, "").Replace(vbLf, ""))
