@@ -743,9 +743,8 @@ ExitLoop1:
                 If intOrderIdx > 0 Then
                     strWhere = Mid(strSQL, intWhereIdx, intOrderIdx - intWhereIdx)
                 Else
-                    ' Without ORDER the copy stops one character short of the end. For "WHERE
-                    ' A=1", 9 characters long, it takes "WHERE A=".
-                    strWhere = Mid(strSQL, intWhereIdx, Len(strSQL) - intWhereIdx)
+                    ' Without ORDER the copy runs to the end of strSQL.
+                    strWhere = Mid(strSQL, intWhereIdx, Len(strSQL) - intWhereIdx + 1)
                 End If
             End If
 

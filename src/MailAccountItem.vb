@@ -95,13 +95,14 @@ Public Class MailAccountCollection : Inherits Generic.List(Of MailAccountItem) :
     ''' 指定した値を探し出します。
     ''' </summary>
     ''' <param name="accountNo">アカウントNO</param>
+    ''' <param name="divisionNo">部課NO</param>
     ''' <returns>見つかればそのインスタンス それ以外はNothing</returns>
     ''' <remarks>見つからなければNothingをかえします。</remarks>
-    Overloads Function FindKey(ByRef accountNo As Long) As MailAccountItem
-        ' AccountNo is not kept unique here, so when there are duplicates the earliest item in the
+    Overloads Function FindKey(ByRef accountNo As Long, ByRef divisionNo As Long) As MailAccountItem
+        ' The pair is not kept unique here, so when there are duplicates the earliest item in the
         ' list wins.
         For Each ma As MailAccountItem In Me
-            If ma.AccountNo.Equals(accountNo) Then Return ma
+            If ma.AccountNo.Equals(accountNo) AndAlso ma.DivisionNo.Equals(divisionNo) Then Return ma
         Next
         Return Nothing
     End Function

@@ -351,7 +351,7 @@ Public Class MailSender
             Throw ex
         Finally
             'ログに登録
-            SendLogWrite(_sendList)
+            If _sendList IsNot Nothing Then SendLogWrite(_sendList)
 
             'データベースログの登録
             dreamLog.FunctionArg02 = String.Format("送信数 {0} 件 ( 成功 {1} 件 失敗 {2} 件 )", lngSendCount, lngSuccess, lngFail)
@@ -366,10 +366,11 @@ Public Class MailSender
             RaiseEvent ProcessCompleted(Me, New EventArgs(), lngSendCount, lngSuccess, lngFail)
 
 
-            _fixedkey.Dispose()
-            _companyList.Dispose()
-            _mailAccountList.Dispose()
-            _sendList.Dispose()
+            ' A cancel before the first list was made leaves these Nothing.
+            If _fixedkey IsNot Nothing Then _fixedkey.Dispose()
+            If _companyList IsNot Nothing Then _companyList.Dispose()
+            If _mailAccountList IsNot Nothing Then _mailAccountList.Dispose()
+            If _sendList IsNot Nothing Then _sendList.Dispose()
         End Try
     End Function
 
@@ -400,9 +401,8 @@ Public Class MailSender
             End If
 
 
-            ' The account cache is keyed by account number only. The first division looked up for
-            ' a number is reused for later items with the same number.
-            Dim accountitem As MailAccountItem = _mailAccountList.FindKey(item.AccountNo)
+            ' The account cache is keyed by account number and division, as the account table is.
+            Dim accountitem As MailAccountItem = _mailAccountList.FindKey(item.AccountNo, item.DivisionNo)
             If accountitem Is Nothing Then
                 accountitem = GetMailAccountItem(item.AccountNo, item.DivisionNo, mailconn)
                 If Not accountitem Is Nothing Then

@@ -140,7 +140,8 @@ Public Class SendMail
 
                 ' 0 means no login. 1 reuses the POP account and password. 2 uses separate SMTP
                 ' credentials. 3 logs in to POP first and sends no SMTP credentials. Any other
-                ' value leaves Username and Password unchanged.
+                ' value leaves Username and Password unchanged. 1 and 2 send the credentials over TLS
+                ' where the server offers it.
                 Select Case item.SmtpAuth
                     Case 0, 3
                         .Username = String.Empty
@@ -150,9 +151,11 @@ Public Class SendMail
                     Case 1
                         .Username = item.Account
                         .Password = item.Password
+                        .Security = Security.Auto
                     Case 2
                         .Username = item.SmtpAccount
                         .Password = item.SmtpPassword
+                        .Security = Security.Auto
                 End Select
 
             End With
@@ -184,7 +187,9 @@ Public Class SendMail
             Throw ex
 
         Finally
-            ' Both fields are cleared even when closing throws, so the next Open starts fresh.
+            ' Both fields are cleared even when closing throws, so the next Open starts fresh; a POP
+            ' connection left open by the throw is released first.
+            If _pop IsNot Nothing Then _pop.Dispose()
             _smtp = Nothing
             _pop = Nothing
         End Try
@@ -231,11 +236,11 @@ Public Class SendMail
         Catch protocolex As ProtocolException
             Dim errtext As String = protocolex.Message
             ' The order of the checks matters. An authentication failure wins first. Next, the
-            ' first recipient's local part is checked for characters not allowed unquoted,
-            ' including the full-width space. That check assumes msg has at least one To address.
+            ' first To recipient's local part, when there is one, is checked for characters not
+            ' allowed unquoted, including the full-width space.
             If Regex.IsMatch(errtext, "authentication failed") Then
                 errmes = "メールアカウント又はパスワードが間違っています。"
-            ElseIf Regex.IsMatch(msg.To(0).User, "[:;()<>\[\]\@\\\, 　]") Then
+            ElseIf msg.To.Count > 0 AndAlso Regex.IsMatch(msg.To(0).User, "[:;()<>\[\]\@\\\, 　]") Then
                 errmes = "宛先メールに禁則文字有り：" & msg.To(0).User & "@" & msg.To(0).Domain
             ElseIf Regex.IsMatch(errtext, "Need RCPT") Then
                 errmes = "宛先アドレス及び送信サーバの設定を確認してください。"

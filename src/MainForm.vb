@@ -472,8 +472,8 @@ Public Class MainForm
 
     ''' <summary>
     ''' The balloon is shown only while the form is minimized. Error and Warning set the tooltip and
-    ''' the alternate icon used by flickerTimer_Tick. Other levels restore the plain tooltip and
-    ''' stop the flicker timer.
+    ''' the alternate icon used by flickerTimer_Tick, and start the flicker timer. Other levels
+    ''' restore the plain tooltip and stop the flicker timer.
     ''' </summary>
     Protected Sub NotifyIconShowBalloon(ByVal balloonText As String, ByVal tipIcon As ToolTipIcon)
         Logger.DebugOut("[NotifyIconShowBalloon]")
@@ -491,6 +491,8 @@ Public Class MainForm
                 notifyIcon.Text = "状態を確認してください"
                 _flickeringIcon = NOTIFY_ICON_WARNING
             End If
+
+            flickerTimer.Enabled = True
 
         Else
 
@@ -1209,13 +1211,14 @@ Public Class MainForm
                     End With
 
                     ' AndAlso short-circuits, so CreateDeliveryList runs only when sending is
-                    ' allowed, ready and idle. Until then, scheduled items stay in
-                    ' _schedulepoolList and are not merged.
+                    ' allowed, ready and idle, and the scheduler is not filling the pool. Until
+                    ' then, scheduled items stay in _schedulepoolList and are not merged.
                     With sendBackgroundWorker
                         '送信可能データがある場合
                         If Not _schedulePause AndAlso
                             Not _sendAbort AndAlso
                             _sendDoReady AndAlso
+                            Not scheduleBackgroundWorker.IsBusy AndAlso
                             Not .IsBusy AndAlso CreateDeliveryList() > 0 Then
 
                             .RunWorkerAsync()

@@ -4,6 +4,8 @@
 Public Enum Security
     ''' <summary>Plain connection, no TLS.</summary>
     None
+    ''' <summary>TLS from the start on port 465; elsewhere STARTTLS when the server offers it.</summary>
+    Auto
 End Enum
 
 Public Class SmtpResult
@@ -57,7 +59,7 @@ Public Class Smtp : Inherits System.ComponentModel.Component
                 _client = New SmtpClient(_trace)
                 _client.Timeout = Timeout
                 If HelloName <> String.Empty Then _client.LocalDomain = HelloName
-                _client.Connect(Server, ServerPort, SecureSocketOptions.None)
+                _client.Connect(Server, ServerPort, If(Security = Security.Auto, SecureSocketOptions.Auto, SecureSocketOptions.None))
                 If Username <> String.Empty Then _client.Authenticate(Username, Password)
             End If
 

@@ -36,8 +36,9 @@ Public Class HistoryAndKeyTests
         Dim folder As String = TestData.NewFolder()
         Dim dream As String = TestData.Dream(folder)
         TestData.Execute(dream, "INSERT INTO B_物件 (物件番号,物件分類,HP公開,登録日,公開オプション) VALUES (1,0,1,'',0),(2,0,0,'',2),(3,2,1,'',0)")
-        TestData.Execute(dream, "INSERT INTO 固定キーマスタ (固定キー,モード,固定キー定義) VALUES (?,0,?),(?,1,?),(?,2,?)",
+        TestData.Execute(dream, "INSERT INTO 固定キーマスタ (固定キー,モード,固定キー定義) VALUES (?,0,?),(?,0,?),(?,1,?),(?,2,?)",
                          "[[ %空き検索% ]]", "SELECT * FROM B_物件 WHERE 物件分類=0 ORDER BY 物件番号",
+                         "[[ %売買検索% ]]", "SELECT * FROM B_物件 WHERE 物件分類=2",
                          "[[ %計算% ]]", "[[ %空き検索% ]]　＋　5　－　[[ %空き検索% ]]　＋　10",
                          "[[ %署名% ]]", "[[ %会社名% ]] 全[[ %全物件数% ]]件 [[ %計算% ]]")
 
@@ -45,8 +46,8 @@ Public Class HistoryAndKeyTests
         Using conn As Common.DbConnection = CType(Activator.CreateInstance(GetType(FixedKeyConverter).Assembly.GetType("System.Data.OleDb.OleDbConnection"), TestData.ConnectionString(dream)), Common.DbConnection)
             conn.Open()
             Using converter As New FixedKeyConverter With {.Connection = conn, .Company = "テスト不動産"}
-                Assert.Equal("空き2 計15 成約1 HP2 テスト不動産 全3件 15 [[ %無い% ]]",
-                             converter.ReplaceKey("空き[[ %空き検索% ]] 計[[ %計算% ]] 成約[[ %成約物件数% ]] HP[[ %HP公開数% ]] [[ %署名% ]] [[ %無い% ]]"))
+                Assert.Equal("空き2 売買1 計15 成約1 HP2 テスト不動産 全3件 15 [[ %無い% ]]",
+                             converter.ReplaceKey("空き[[ %空き検索% ]] 売買[[ %売買検索% ]] 計[[ %計算% ]] 成約[[ %成約物件数% ]] HP[[ %HP公開数% ]] [[ %署名% ]] [[ %無い% ]]"))
             End Using
         End Using
     End Sub

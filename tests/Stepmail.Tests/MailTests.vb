@@ -11,7 +11,7 @@ Public Class MailTests
 
     <Fact>
     Public Sub SmtpLoginUsesTheAccountOfItsAuthModeAndARefusalIsToldToTheUser()
-        Using server As New SmtpTestServer With {.User = "smtp-user", .Password = "pass"}
+        Using server As New SmtpTestServer With {.User = "smtp-user", .Password = "pass", .RefusedRecipient = "nobody@example.jp"}
             Dim item As New SendItem
             Dim msg As New MessageStream With {.From = New MailAddress("step@example.jp"), .To = New MailAddresses("taro@example.jp", ";"), .Subject = "s", .Text = "t"}
             Using sender As New SendMail
@@ -23,8 +23,26 @@ Public Class MailTests
                 Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Function() sender.Send(item, msg))
                 Assert.Equal("メールアカウント又はパスワードが間違っています。", refused.Message)
                 sender.Close()
+
+                ' A refused recipient of a message without To is told as the server said it.
+                Dim bccOnly As New MessageStream With {.From = msg.From, .BCC = New MailAddresses("nobody@example.jp", ";"), .Subject = "s", .Text = "t"}
+                sender.Open(Account(server.Port, 2))
+                refused = Assert.ThrowsAny(Of Exception)(Function() sender.Send(item, bccOnly))
+                Assert.StartsWith("550", refused.Message)
+                sender.Close()
             End Using
             Assert.Equal({"smtp-user"}, server.Messages.Select(Function(m) m.Login))
+        End Using
+
+        ' Credentials go only over TLS when the server offers STARTTLS.
+        Using server As New SmtpTestServer With {.User = "smtp-user", .Password = "pass", .OfferStartTls = True}
+            Using sender As New SendMail
+                sender.Open(Account(server.Port, 2))
+                Assert.ThrowsAny(Of Exception)(Function() sender.Send(New SendItem, New MessageStream With {.From = New MailAddress("step@example.jp"), .To = New MailAddresses("taro@example.jp", ";"), .Subject = "s", .Text = "t"}))
+                sender.Close()
+            End Using
+            Assert.True(server.StartTlsAsked)
+            Assert.Empty(server.Messages)
         End Using
     End Sub
 

@@ -49,7 +49,9 @@ Public Class SchedulerTests
             Dim nextStep As Date = CDate(TestData.Execute(dream, "SELECT 送信日時 FROM 配信予定リスト WHERE 顧客リストID=1 AND ステップNo=2"))
             TestData.Execute(dream, "UPDATE 配信予定リスト SET 送信日時=? WHERE 顧客リストID=1 AND ステップNo=1", TestData.Stamp(late))
             TestData.Execute(dream, "DELETE FROM 配信予定リスト WHERE 顧客リストID=2 AND ステップNo=2")
-            TestData.Execute(dream, "INSERT INTO ステップ送信テスト (シナリオID,ステップNo,分割番号) VALUES (1,1,0)")
+            TestData.Execute(dream, "INSERT INTO ステップ送信テスト (シナリオID,ステップNo,分割番号) VALUES (1,1,1)")
+            TestData.Execute(TestData.Mail(folder), "INSERT INTO メールアカウントマスタ SELECT 番号,1,'支店係','branch@example.jp',アカウント名,パスワード,POP3,POP3ポート番号," &
+                             "SMTP認証アカウント,SMTP認証パスワード,SMTP,SMTPポート番号,SMTP認証,サーバーにコピー,保管日数,タイムアウト FROM メールアカウントマスタ WHERE 番号=1")
             File.WriteAllText(folder & "B_system/B_SysHp.ini", "[Homepage]" & vbCrLf & "NewUpDate=7" & vbCrLf, Encoding.GetEncoding("shift_jis"))
             TestData.Execute(dream, "INSERT INTO B_物件 (物件番号,物件分類,HP公開,登録日,公開オプション,元付業者No,客付業者No) VALUES (3,0,1,?,0,0,0)", Date.Today.AddDays(-3).ToString("yy/MM/dd", Globalization.CultureInfo.InvariantCulture))
             TestData.Execute(dream, "UPDATE ステップ SET PC本文=PC本文 || '新着 [[ %新着全物件数% ]] 件' WHERE シナリオID=1 AND ステップNo=1")
@@ -60,6 +62,16 @@ Public Class SchedulerTests
 
             Dim pool As New ScheduleCollection
             Assert.Equal(3, Schedule(folder, pool))
+            Using sender As New MailSender
+                ' A cancel already pending on the first pass ends it cleanly and sends nothing.
+                Dim cancelled As New BackgroundWorker With {.WorkerSupportsCancellation = True}
+                cancelled.CancelAsync()
+                Dim args As New DoWorkEventArgs(Nothing)
+                sender.ApplicationPath = folder
+                sender.WorkList = pool
+                Assert.False(sender.DoProc(cancelled, args))
+                Assert.True(args.Cancel)
+            End Using
             Using sender As New MailSender
                 sender.DreamConnectionString = TestData.ConnectionString(dream)
                 sender.MailConnectionString = TestData.ConnectionString(TestData.Mail(folder))
@@ -80,6 +92,8 @@ Public Class SchedulerTests
             Assert.Contains(server.Messages, Function(m) m.Recipients.Contains("<bcc@example.jp>"))
             Assert.Equal(2, mails.Where(Function(m) m.Subject.StartsWith(SharedParameter.TestTitle)).Count())
             Assert.StartsWith(SharedParameter.TestMessage, mails.First(Function(m) m.Subject.StartsWith(SharedParameter.TestTitle)).TextBody.Replace(vbCr, "").Replace(vbLf, ""))
+            ' The division 1 test request is sent with division 1's account.
+            Assert.Equal("branch@example.jp", mails.First(Function(m) m.Subject.StartsWith(SharedParameter.TestTitle)).From.Mailboxes.Single().Address)
 
             Assert.Equal(3, Directory.GetFiles(folder & "B_mail/送信済フォルダ", "*.eml").Length)
             Assert.Equal(3L, CLng(TestData.Execute(TestData.Mail(folder), "SELECT COUNT(*) FROM メールフォルダ")))

@@ -5,7 +5,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' A small SMTP server on 127.0.0.1 for the tests: EHLO, AUTH PLAIN (only User/Password pass),
-''' MAIL, RCPT, DATA, RSET, NOOP, QUIT. Each accepted message is kept with its envelope and login.
+''' MAIL, RCPT (RefusedRecipient is refused), DATA, RSET, NOOP, QUIT, and STARTTLS when offered (it
+''' notes the request and hangs up). Each accepted message is kept with its envelope and login.
 ''' </summary>
 Public Class SmtpTestServer
     Implements IDisposable
@@ -21,6 +22,9 @@ Public Class SmtpTestServer
     Public ReadOnly Messages As New List(Of Received)
     Public Property User As String = String.Empty
     Public Property Password As String = String.Empty
+    Public Property RefusedRecipient As String = String.Empty
+    Public Property OfferStartTls As Boolean
+    Public Property StartTlsAsked As Boolean
 
     Public Sub New()
         _listener.Start()
@@ -60,7 +64,11 @@ Public Class SmtpTestServer
                     Dim verb As String = line.Split(" "c)(0).ToUpperInvariant()
                     Select Case verb
                         Case "EHLO", "HELO"
-                            writer.WriteLine("250-localhost" & vbCrLf & "250 AUTH PLAIN")
+                            writer.WriteLine("250-localhost" & vbCrLf & If(OfferStartTls, "250-STARTTLS" & vbCrLf, "") & "250 AUTH PLAIN")
+                        Case "STARTTLS"
+                            StartTlsAsked = True
+                            writer.WriteLine("220 Ready to start TLS")
+                            Exit Do
                         Case "AUTH"
                             Dim parts As String() = line.Split(" "c)
                             Dim response As String
@@ -81,8 +89,12 @@ Public Class SmtpTestServer
                             current.From = line.Substring(line.IndexOf(":"c) + 1).Trim()
                             writer.WriteLine("250 OK")
                         Case "RCPT"
-                            current.Recipients.Add(line.Substring(line.IndexOf(":"c) + 1).Trim())
-                            writer.WriteLine("250 OK")
+                            If RefusedRecipient <> String.Empty AndAlso line.Contains(RefusedRecipient) Then
+                                writer.WriteLine("550 5.1.1 No such user")
+                            Else
+                                current.Recipients.Add(line.Substring(line.IndexOf(":"c) + 1).Trim())
+                                writer.WriteLine("250 OK")
+                            End If
                         Case "DATA"
                             writer.WriteLine("354 End data with <CR><LF>.<CR><LF>")
                             Dim data As New StringBuilder
