@@ -506,6 +506,8 @@ Public Class MainForm
 
     Public Delegate Sub NotifyIconChangeHandler(ByVal icon As String)
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     ''' <summary>
     ''' A key missing from size16ImageList makes the Bitmap constructor throw. The exception is only
     ''' logged, and the tray icon stays as it was.
@@ -516,11 +518,15 @@ Public Class MainForm
         Try
 
             Using img As Bitmap = New Bitmap(size16ImageList.Images(iconKey))
-                Using ic As Icon = Icon.FromHandle(img.GetHicon())
+                Dim hIcon As IntPtr = img.GetHicon()
+                Using ic As Icon = Icon.FromHandle(hIcon)
                     ' Every key passed here must be registered in size16ImageList. The designer
                     ' registers NOTIFY_ICON_* through these same constants.
-                    notifyIcon.Icon = ic
+                    notifyIcon.Icon = CType(ic.Clone(), Icon)
                 End Using
+                ' The tray keeps its own copy; GetHicon's handle is freed here (Windows only has
+                ' DestroyIcon).
+                If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
             End Using
 
         Catch ex As Exception
