@@ -11,9 +11,9 @@ Public Class MailTests
 
     <Fact>
     Public Sub SmtpLoginUsesTheAccountOfItsAuthModeAndARefusalIsToldToTheUser()
+        Dim item As New SendItem
+        Dim msg As New MessageStream With {.From = New MailAddress("step@example.jp"), .To = New MailAddresses("taro@example.jp", ";"), .Subject = "s", .Text = "t"}
         Using server As New SmtpTestServer With {.User = "smtp-user", .Password = "pass", .RefusedRecipient = "nobody@example.jp"}
-            Dim item As New SendItem
-            Dim msg As New MessageStream With {.From = New MailAddress("step@example.jp"), .To = New MailAddresses("taro@example.jp", ";"), .Subject = "s", .Text = "t"}
             Using sender As New SendMail
                 sender.Open(Account(server.Port, 2))
                 Assert.True(sender.Send(item, msg))
@@ -38,7 +38,7 @@ Public Class MailTests
         Using server As New SmtpTestServer With {.User = "smtp-user", .Password = "pass", .OfferStartTls = True}
             Using sender As New SendMail
                 sender.Open(Account(server.Port, 2))
-                Assert.ThrowsAny(Of Exception)(Function() sender.Send(New SendItem, New MessageStream With {.From = New MailAddress("step@example.jp"), .To = New MailAddresses("taro@example.jp", ";"), .Subject = "s", .Text = "t"}))
+                Assert.ThrowsAny(Of Exception)(Function() sender.Send(item, msg))
                 sender.Close()
             End Using
             Assert.True(server.StartTlsAsked)
