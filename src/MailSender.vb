@@ -276,7 +276,7 @@ Public Class MailSender
 
                         Logger.InfoOut("[MailSender][DoProc]" & strAlertMessage)
                         '送信警告状態を設定する
-                        item.AlertLevel = 3						'連絡不要
+                        item.AlertLevel = SendItem.EnumSendAlertLevel.Error						'連絡不要
                         item.AlertMessage = strAlertMessage
                         item.AlertDate = Date.Now
                         'テスト送信の削除を行う
@@ -298,7 +298,7 @@ Public Class MailSender
 
                     Logger.WarnOut("[MailSender][DoProc.3->Catch]", ex)
                     '送信警告状態を設定する
-                    item.AlertLevel = 3						'連絡不要
+                    item.AlertLevel = SendItem.EnumSendAlertLevel.Error						'連絡不要
                     item.AlertMessage = ex.Message
                     item.AlertDate = Date.Now
                 Finally
@@ -317,9 +317,9 @@ Public Class MailSender
                 Else
                     lngFail = lngFail + 1
                 End If
-                '送風中のアラートレベルが設定されていない場合成功として登録
-                If item.AlertLevel = 0 Then
-                    item.AlertLevel = 1
+                '送信中のアラートレベルが設定されていない場合成功として登録
+                If item.AlertLevel = SendItem.EnumSendAlertLevel.Nothing Then
+                    item.AlertLevel = SendItem.EnumSendAlertLevel.Info
                     item.AlertMessage = "送信に成功しました。"
                     item.AlertDate = Date.Now
                 End If
@@ -867,7 +867,7 @@ Public Class MailSender
                 '警告用イベントを呼び出す
                 RaiseEvent ProcessAlert(Me, New EventArgs(), strAlertMessage)
 
-                item.AlertLevel = 2
+                item.AlertLevel = SendItem.EnumSendAlertLevel.Warning
                 item.AlertMessage = strAlertMessage
                 item.AlertDate = Date.Now
             End If
@@ -883,7 +883,7 @@ Public Class MailSender
                 '警告用イベントを呼び出す
                 RaiseEvent ProcessAlert(Me, New EventArgs(), strAlertMessage)
 
-                item.AlertLevel = 2
+                item.AlertLevel = SendItem.EnumSendAlertLevel.Warning
                 item.AlertMessage = strAlertMessage
                 item.AlertDate = Date.Now
             End If
@@ -910,7 +910,7 @@ Public Class MailSender
             '警告用イベントを呼び出す
             RaiseEvent ProcessAlert(Me, New EventArgs(), strAlertMessage)
 
-            item.AlertLevel = 3
+            item.AlertLevel = SendItem.EnumSendAlertLevel.Error
             item.AlertMessage = strAlertMessage
             item.AlertDate = Date.Now
         End If
@@ -982,7 +982,7 @@ Public Class MailSender
 
                 ' A send exception is caught here and not rethrown. The item is marked level 3 and
                 ' DoProc goes on to the next item.
-                item.AlertLevel = 3
+                item.AlertLevel = SendItem.EnumSendAlertLevel.Error
                 item.AlertMessage = ex.Message
                 item.AlertDate = Date.Now
                 blnResult = False
@@ -1104,7 +1104,7 @@ Public Class MailSender
             '警告用イベントを呼び出す
             RaiseEvent ProcessAlert(Me, New EventArgs(), ex.Message)
 
-            item.AlertLevel = 3
+            item.AlertLevel = SendItem.EnumSendAlertLevel.Error
             item.AlertMessage = ex.Message
             item.AlertDate = Date.Now
         Finally
