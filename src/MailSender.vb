@@ -1025,18 +1025,14 @@ Public Class MailSender
     Protected Function ReplacingProhibitionWord(ByRef word As String) As String
         '半角ｶﾅの正規表現
         '\uFF61-\uFF9F
-        Dim tmp_string As String = String.Empty
         ' Whole runs of U+FF61–U+FF9F are matched, so one StrConv call sees a kana together with
         ' any following sound marks.
-        tmp_string = System.Text.RegularExpressions.Regex.Replace(word, "[\uFF61-\uFF9F]+", AddressOf HarfKanaReplacer)
-        Return tmp_string
+        Return System.Text.RegularExpressions.Regex.Replace(word, "[\uFF61-\uFF9F]+", AddressOf HarfKanaReplacer)
     End Function
 
 
     Protected Function HarfKanaReplacer(ByVal m As System.Text.RegularExpressions.Match) As String
-        Dim tmp_string As String = m.ToString()
-        tmp_string = StrConv(tmp_string, VbStrConv.Wide, 0)
-        Return tmp_string
+        Return StrConv(m.ToString(), VbStrConv.Wide, 0)
     End Function
 
     Protected Function DoDataUpdate(ByRef item As SendItem, ByRef msgpc As MessageStream, ByRef msgmobile As MessageStream) As Boolean
