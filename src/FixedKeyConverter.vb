@@ -782,44 +782,44 @@ ExitLoop1:
     End Function
 
     Private Function GetUseFixedKeyData(ByRef strData As String) As Long
-        Dim CaseIsArray() As String = Nothing
+        Dim strTokens() As String = Nothing
         Dim intIdx As Integer
         Dim lngReturn As Long
         Dim strReturn As String
 
-        CaseIsArray = Split(strData, ChrW(&H3000))
+        strTokens = Split(strData, ChrW(&H3000))
         ' A single part, or none, gives 0.
-        If CaseIsArray.GetUpperBound(0) <= 0 Then Return 0
+        If strTokens.GetUpperBound(0) <= 0 Then Return 0
         lngReturn = 0
         strReturn = String.Empty
-        'CaseIsArray(0)がマスタ固定キーとは限らないのであらかじめ置換しておく
-        For intIdx = 0 To CaseIsArray.GetUpperBound(0)
-            If InStr(1, CaseIsArray(intIdx), "[[ %") <> 0 Then
+        'strTokens(0)がマスタ固定キーとは限らないのであらかじめ置換しておく
+        For intIdx = 0 To strTokens.GetUpperBound(0)
+            If InStr(1, strTokens(intIdx), "[[ %") <> 0 Then
                 ' A key is tried first as a mode 0 search count. Only when no such row exists is
                 ' it tried as a mode 1 definition, evaluated by this same method. Parts without
                 ' "[[ %" are taken literally.
-                strReturn = GetCountFromFixedKey(CaseIsArray(intIdx))
+                strReturn = GetCountFromFixedKey(strTokens(intIdx))
                 If strReturn = "" Then
-                    strReturn = GetCountFromFixedKey(CaseIsArray(intIdx), FIXED_KEY_MAKEMODE.enmUseFixedKey)
+                    strReturn = GetCountFromFixedKey(strTokens(intIdx), FIXED_KEY_MAKEMODE.enmUseFixedKey)
                     If strReturn <> "" Then
                         strReturn = GetUseFixedKeyData(strReturn).ToString
                     End If
                 ElseIf strReturn = "Nothing" Then
                     strReturn = ""
                 End If
-                CaseIsArray(intIdx) = strReturn
+                strTokens(intIdx) = strReturn
             End If
         Next
 
         ' The first part is the starting value. Each full-width ＋ or － applies to the part after
         ' it, and other parts are skipped. An empty or non-numeric operand, or an operator at the
         ' end, throws. GetFixedKeyMast then catches it and yields empty.
-        lngReturn = CType(CaseIsArray(0), Long)
-        For intIdx = 0 To CaseIsArray.GetUpperBound(0)
-            If CaseIsArray(intIdx) = "＋" Then
-                lngReturn = lngReturn + CType(CaseIsArray(intIdx + 1), Long)
-            ElseIf CaseIsArray(intIdx) = "－" Then
-                lngReturn = lngReturn - CType(CaseIsArray(intIdx + 1), Long)
+        lngReturn = CType(strTokens(0), Long)
+        For intIdx = 0 To strTokens.GetUpperBound(0)
+            If strTokens(intIdx) = "＋" Then
+                lngReturn = lngReturn + CType(strTokens(intIdx + 1), Long)
+            ElseIf strTokens(intIdx) = "－" Then
+                lngReturn = lngReturn - CType(strTokens(intIdx + 1), Long)
             End If
         Next
 

@@ -119,7 +119,7 @@ Public Class MailSender
         Dim strAlertMessage As String
         Dim lngTotal, lngSuccess, lngFail As Long
         Dim lngSendCount As Long
-        Dim swTwhole As Stopwatch
+        Dim swTotal As Stopwatch
         Dim swWork As Stopwatch
         Dim swSend As Stopwatch
         Dim swUpdate As Stopwatch
@@ -129,7 +129,7 @@ Public Class MailSender
         lngSuccess = 0
         lngFail = 0
         strAlertMessage = String.Empty
-        swTwhole = New Stopwatch()
+        swTotal = New Stopwatch()
         swWork = New Stopwatch()
         swSend = New Stopwatch()
         swUpdate = New Stopwatch()
@@ -150,8 +150,8 @@ Public Class MailSender
             Threading.Thread.Sleep(500)
 
             'ストップウォッチ準備
-            swTwhole.Reset()
-            swTwhole.Start()
+            swTotal.Reset()
+            swTotal.Start()
 
             'リスト準備
             If _sendList Is Nothing Then                            '送信リスト準備
@@ -254,7 +254,7 @@ Public Class MailSender
                     ' 12.
                     Dim intPercentage As Integer = CType((lngWorkCount / lngTotal * 100), Integer)
                     '送信中
-                    RaiseEvent Sendmailing(Me, New EventArgs(), item, intPercentage, lngTotal, lngWorkCount, swTwhole.ElapsedMilliseconds)
+                    RaiseEvent Sendmailing(Me, New EventArgs(), item, intPercentage, lngTotal, lngWorkCount, swTotal.ElapsedMilliseconds)
                     If item.MailAccount IsNot Nothing Then
                         blnResult = DoSendStepmail(item, pcmsg, mobilemsg)
                         swSend.Stop()
@@ -358,8 +358,8 @@ Public Class MailSender
             dreamLog.Write()
 
             'ストップウォッチの停止
-            swTwhole.Stop()
-            Logger.DebugOut("[MailSender][DoProc]Total=" & swTwhole.ElapsedMilliseconds.ToString() & " ミリ秒")
+            swTotal.Stop()
+            Logger.DebugOut("[MailSender][DoProc]Total=" & swTotal.ElapsedMilliseconds.ToString() & " ミリ秒")
 
 
             '処理終了
@@ -1027,11 +1027,11 @@ Public Class MailSender
         '\uFF61-\uFF9F
         ' Whole runs of U+FF61–U+FF9F are matched, so one StrConv call sees a kana together with
         ' any following sound marks.
-        Return System.Text.RegularExpressions.Regex.Replace(word, "[\uFF61-\uFF9F]+", AddressOf HarfKanaReplacer)
+        Return System.Text.RegularExpressions.Regex.Replace(word, "[\uFF61-\uFF9F]+", AddressOf HalfKanaReplacer)
     End Function
 
 
-    Protected Function HarfKanaReplacer(ByVal m As System.Text.RegularExpressions.Match) As String
+    Protected Function HalfKanaReplacer(ByVal m As System.Text.RegularExpressions.Match) As String
         Return StrConv(m.ToString(), VbStrConv.Wide, 0)
     End Function
 

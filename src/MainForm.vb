@@ -1018,7 +1018,7 @@ Public Class MainForm
 
         Dim loopWait As Integer = 0
         Dim lockWait As Integer = 0
-        Dim sendWait As Integer = 0
+        Dim msgWait As Integer = 0
         Dim schedWait As Integer = 0
         Dim dispMessage As String = String.Empty
         Dim dispIcon As String = String.Empty
@@ -1128,14 +1128,14 @@ Public Class MainForm
 
                 End If
 
-                sendWait += 1
+                msgWait += 1
 
                 With msgBackgroundWorker
                     ' The host message file is polled about once a second, and this happens
                     ' whether or not this instance owns the lock.
-                    If sendWait \ 10 >= 1 AndAlso Not .IsBusy Then
+                    If msgWait \ 10 >= 1 AndAlso Not .IsBusy Then
                         .RunWorkerAsync()
-                        sendWait = 0
+                        msgWait = 0
                     End If
                 End With
 
