@@ -23,7 +23,7 @@ Public Class MailUtils
             smtp.Connection.Receive()
 
             ' SMTP commands must end with CR LF.
-            smtp.Connection.Send("EHLO " & info.SmtpServer & Chr(13) & Chr(10))
+            smtp.Connection.Send("EHLO " & info.SmtpServer & vbCrLf)
             smtp.Connection.Receive()
 
             Return True
