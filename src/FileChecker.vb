@@ -120,11 +120,9 @@ Public Class FileChecker : Implements IDisposable
 
         If Not buf Is Nothing AndAlso buf.GetLength(0) >= 3 Then
             Try
-                Dim l2 As String = buf(1)
-                Dim l3 As String = buf(2)
-                If String.Compare(l2, Me.Unique) = 0 Then
+                If String.Compare(buf(1), Me.Unique) = 0 Then
                     If chkGuid Then
-                        If String.Compare(l3, Me.Guid.ToString()) = 0 Then
+                        If String.Compare(buf(2), Me.Guid.ToString()) = 0 Then
                             ret = True
                         End If
                     Else
