@@ -56,8 +56,7 @@ Public Class StartTests
         Using server As New SmtpTestServer, program As Process = Start(folder, "-SA")
             TestData.AddExample(folder, server.Port)
             TestData.Execute(TestData.Dream(folder), "DELETE FROM 配信予定リスト")
-            Assert.True(WaitFor(Function() HostLog(folder, "起動"), 60))
-            Assert.True(File.Exists(folder & "stepmail_locked"))
+            Assert.True(WaitFor(Function() HostLog(folder, "起動") AndAlso File.Exists(folder & "stepmail_locked"), 60))
 
             HostFolder.PostNotice(folder, "mod process pause request.")
             Assert.True(WaitFor(Function() HostLog(folder, "配信スケジュール監視を停止%"), 30))
